@@ -193,7 +193,7 @@ Module Main
 
 
                 ' Syötetään profiilitiedoista ClientXML-elementtien ympärille report-elementin sisään
-                Dim oWMI As New clsWMI
+                Dim oWMI As New WMIConnector
                 Dim oADutils As New ADUtils
                 ' An empty primary user is written as "N/A", so the attribute is never blank.
                 Dim PrimaryUser As String = oADutils.GetPrimaryUser

@@ -43,6 +43,66 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://localhost:18443")>  _
+        Public ReadOnly Property EndpointPrefix() As String
+            Get
+                Return CType(Me("EndpointPrefix"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("profiler")>  _
+        Public ReadOnly Property UsernameForAuth() As String
+            Get
+                Return CType(Me("UsernameForAuth"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("profiler-local")>  _
+        Public ReadOnly Property PasswordForAuth() As String
+            Get
+                Return CType(Me("PasswordForAuth"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("True")>  _
+        Public ReadOnly Property UpdateAllowed() As Boolean
+            Get
+                Return CType(Me("UpdateAllowed"),Boolean)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property InstallationID() As String
+            Get
+                Return CType(Me("InstallationID"),String)
+            End Get
+            Set
+                Me("InstallationID") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("0")>  _
+        Public Property NonActivatedCounter() As Integer
+            Get
+                Return CType(Me("NonActivatedCounter"),Integer)
+            End Get
+            Set
+                Me("NonActivatedCounter") = value
+            End Set
+        End Property
     End Class
 End Namespace
 
