@@ -146,7 +146,7 @@ Friend Class ProfilerBaseClass
     ''' </summary>
     Protected Friend Sub StoreXML(ByVal FileName As String, ByVal XML As String)
         Try
-            File.WriteAllText(Path.Combine(ProgramFolder("Reports"), FileName), XML, Encoding.UTF8)
+            File.WriteAllText(Path.Combine(ProgramFolder("Reports"), FileName), XML)
         Catch ex As Exception
             Log("Error in StoreXML(): " & ex.Message, LogCategories.ExceptionLog)
         End Try

@@ -46,6 +46,15 @@ Friend Class ProgramRun
         End Using
     End Function
 
+    ''' <summary>
+    ''' Creates the scheduled task through the program and returns the task's file.
+    ''' </summary>
+    Friend Function CreateTask() As String
+        Start(CustomerID & " createtasks")
+        Xunit.Assert.True(WaitFor(Function() File.Exists(TaskFile)))
+        Return File.ReadAllText(TaskFile)
+    End Function
+
     Friend Function ReadLog(ByVal Name As String) As String
         Dim LogFile As String = Path.Combine(Folder, "Logs", Name)
         Return If(File.Exists(LogFile), File.ReadAllText(LogFile), "")

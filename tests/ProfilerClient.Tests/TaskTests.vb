@@ -11,16 +11,10 @@ Public Class TaskTests
         ProgramRun.ClearStores()
     End Sub
 
-    Private Shared Function CreateTask(ByVal Run As ProgramRun) As String
-        Run.Start(ProgramRun.CustomerID & " createtasks")
-        Assert.True(ProgramRun.WaitFor(Function() File.Exists(ProgramRun.TaskFile)))
-        Return File.ReadAllText(ProgramRun.TaskFile)
-    End Function
-
     <Fact>
     Public Sub CreateTasksLeavesADailyTaskThatRunsTheProgramWithTheID()
         Dim Run As New ProgramRun
-        Dim Task As String = CreateTask(Run)
+        Dim Task As String = Run.CreateTask()
         Assert.Contains("sc=daily", Task)
         Assert.Contains("tr=""" & Path.Combine(Run.Folder, "ProfilerClient.exe") & """ " & ProgramRun.CustomerID, Task)
         Assert.Matches("st=\d\d:\d\d", Task)
@@ -29,7 +23,7 @@ Public Class TaskTests
     <Fact>
     Public Sub DeleteTasksRemovesTheTask()
         Dim Run As New ProgramRun
-        CreateTask(Run)
+        Run.CreateTask()
         Run.Start("deletetasks")
         Assert.True(ProgramRun.WaitFor(Function() Not File.Exists(ProgramRun.TaskFile)))
     End Sub
@@ -37,7 +31,7 @@ Public Class TaskTests
     <Fact>
     Public Sub UninstallRemovesTheTaskAndTheProduct()
         Dim Run As New ProgramRun
-        CreateTask(Run)
+        Run.CreateTask()
         Run.Start(ProgramRun.CustomerID & " uninstall")
         Assert.True(ProgramRun.WaitFor(Function() File.Exists(ProgramRun.MsiLog) AndAlso Not File.Exists(ProgramRun.TaskFile)))
         Assert.Equal({"remove {E5F07292-91FF-41B8-BD67-F9B50CC5E0A9}"}, File.ReadAllLines(ProgramRun.MsiLog))

@@ -1,0 +1,110 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports System.Xml
+Imports Microsoft.Win32
+Imports Xunit
+
+''' <summary>
+''' Jobs 5, 6, 8, 12 and 13: runs of the built program against the stand-in of the profiler web
+''' services. A second argument skips the 120 s start-up wait.
+''' </summary>
+Public Class ServicesTests
+    Implements IClassFixture(Of ServicesRun)
+
+    Private Const UnknownID As String = "9a0c0305-e82c-4f89-11d3-3f2504e03301"
+    Private Const Activated As String = "<customer id=""" & ProgramRun.CustomerID & """ activated=""true"" />"
+    Private ReadOnly Services As ServicesRun
+
+    Public Sub New(ByVal Services As ServicesRun)
+        Me.Services = Services
+        ProgramRun.ClearStores()
+        If Directory.Exists(ServicesRun.ReportsFolder) Then Directory.Delete(ServicesRun.ReportsFolder, True)
+    End Sub
+
+    Private Shared Function StoredReports(ByVal Run As ProgramRun) As String()
+        Dim Folder As String = Path.Combine(Run.Folder, "Reports")
+        Return If(Directory.Exists(Folder), Directory.GetFiles(Folder), {})
+    End Function
+
+    <Fact>
+    Public Sub DeniedRunsAreCountedTheActivatedRunResetsThemAndTheFifthDenialDeletesTheTask()
+        Services.Write(Activated)
+        Dim Run As New ProgramRun
+        Run.CreateTask()
+        For Denial As Integer = 1 To 4
+            Assert.Contains("Access for this Organization ID is denied", Run.Start(UnknownID & " now"))
+        Next
+        Run.Start(ProgramRun.CustomerID & " now")
+        Assert.Single(StoredReports(Run))
+        For Denial As Integer = 1 To 4
+            Run.Start(UnknownID & " now")
+        Next
+        Assert.True(File.Exists(ProgramRun.TaskFile))
+        Run.Start(UnknownID & " now")
+        Assert.True(ProgramRun.WaitFor(Function() Not File.Exists(ProgramRun.TaskFile)))
+    End Sub
+
+    <Fact>
+    Public Sub ANewerVersionIsDownloadedCheckedAndInstalledAndTheTaskMovesTenMinutes()
+        File.WriteAllText(Path.Combine(Services.Folder, "ProfilerClient-1.0.72.msi"), "package 1.0.72")
+        Services.Write("<version number=""1.0.72"" package=""ProfilerClient-1.0.72.msi"" updateInfo=""fixes"" />" & Activated)
+        Dim Run As New ProgramRun
+        Run.CreateTask()
+        Run.Start(ProgramRun.CustomerID & " now")
+        Assert.True(ProgramRun.WaitFor(Function() File.Exists(ProgramRun.MsiLog) AndAlso File.ReadAllLines(ProgramRun.MsiLog).Length = 2))
+        Dim Lines As String() = File.ReadAllLines(ProgramRun.MsiLog)
+        Assert.Equal("remove {E5F07292-91FF-41B8-BD67-F9B50CC5E0A9}", Lines(0))
+        Dim Install As Match = Regex.Match(Lines(1), "^install (.+\.msi) CUSTOMERID=" & ProgramRun.CustomerID & "$")
+        Assert.True(Install.Success, Lines(1))
+        Assert.Equal("package 1.0.72", File.ReadAllText(Install.Groups(1).Value))
+        Dim Moved As String() = {Now.AddMinutes(9).ToString("HH:mm"), Now.AddMinutes(10).ToString("HH:mm")}
+        Assert.True(ProgramRun.WaitFor(Function() Moved.Any(Function(Time) File.ReadAllText(ProgramRun.TaskFile).Contains("st=" & Time))))
+        Assert.Empty(StoredReports(Run))
+    End Sub
+
+    <Fact>
+    Public Sub APackageWhoseChecksumDoesNotMatchIsNotInstalled()
+        File.WriteAllText(Path.Combine(Services.Folder, "ProfilerClient-1.0.72.msi"), "package 1.0.72")
+        Services.Write("<version number=""1.0.72"" package=""ProfilerClient-1.0.72.msi"" checksum=""" & New String("0"c, 64) & """ />" & Activated)
+        Dim Run As New ProgramRun
+        Run.Start(ProgramRun.CustomerID & " now")
+        Assert.Contains("ValidateNewPackage(): ", Run.ReadLog("ProfilerDebugging.log"))
+        Assert.Single(StoredReports(Run))
+        Assert.False(File.Exists(ProgramRun.MsiLog))
+    End Sub
+
+    <Fact>
+    Public Sub AnActivatedRunReportsTheSoftwareStoresAndUploadsTheReportAndMovesTheTask()
+        Const Uninstall As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\ProfilerClientTestApp"
+        Using Key As RegistryKey = Registry.LocalMachine.CreateSubKey(Uninstall)
+            Key.SetValue("DisplayName", "Test App")
+            Key.SetValue("DisplayVersion", "2.1")
+        End Using
+        Try
+            Services.Write("<customer id=""" & ProgramRun.CustomerID & """ activated=""true"">" &
+                           "<ProfilerParameter type=""WMI"" class=""Win32_OperatingSystem"" caption=""OperatingSystem"" />" &
+                           "<ProfilerClientClass class=""WMI"" lastTimestamp="""" /></customer>")
+            Dim Run As New ProgramRun
+            Run.CreateTask()
+            Run.Start(ProgramRun.CustomerID & " now")
+
+            Dim Stored As String = File.ReadAllText(StoredReports(Run).Single)
+            Dim Report As New XmlDocument
+            Report.LoadXml(Stored)
+            Dim App As XmlElement = CType(Report.SelectSingleNode("/report/Softwares/item[@DisplayName='Test App']"), XmlElement)
+            Assert.Equal("2.1", App.GetAttribute("DisplayVersion"))
+            ' Mono's registry keeps key names in lower case.
+            Assert.Equal("ProfilerClientTestApp", App.GetAttribute("RegistryKeyName"), ignoreCase:=True)
+
+            Assert.Contains("UploadXML(): true", Run.ReadLog("ProfilerConnectorDebugging.log"))
+            Assert.Equal(Stored, File.ReadAllText(Directory.GetFiles(ServicesRun.ReportsFolder).Single))
+
+            Dim NextRun As Match = Regex.Match(Run.ReadLog("ProfilerDebugging.log"), "schtasks.exe /change /tn ProfilerClient /st (\d\d:\d\d)")
+            Assert.True(NextRun.Success)
+            Assert.True(ProgramRun.WaitFor(Function() File.ReadAllText(ProgramRun.TaskFile).Contains("st=" & NextRun.Groups(1).Value)))
+        Finally
+            Registry.LocalMachine.DeleteSubKeyTree(Uninstall)
+        End Try
+    End Sub
+
+End Class
