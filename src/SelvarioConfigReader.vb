@@ -221,7 +221,7 @@ Friend Class SelvarioConfigReader
             With CreateObject("Microsoft.Update.Session")
                 With .CreateupdateSearcher()
                     total = .GetTotalHistoryCount
-                    upLast = .QueryHistory(1, total)
+                    upLast = .QueryHistory(0, total)
                 End With
                 ' cdt ends up holding the newest date found in the history entries.
                 For Each ddate In upLast

@@ -4,7 +4,7 @@
 # Usage, as root: bash stubs/make-cert.sh [PORT]   (18443 by default, as in src/App.config)
 set -euo pipefail
 port="${1:-18443}"
-listener="$HOME/.config/.mono/httplistener"
+listener="${XDG_CONFIG_HOME:-$HOME/.config}/.mono/httplistener"
 work="$(mktemp -d)"
 trap 'rm -rf "$work"' EXIT
 openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=localhost" \

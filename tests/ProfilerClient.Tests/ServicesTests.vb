@@ -107,4 +107,48 @@ Public Class ServicesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ARunReportsWmiClassesConfigurationChecksPrimaryUserAndSid()
+        Const CheckedKey As String = "SOFTWARE\ProfilerClientTest"
+        Registry.LocalMachine.CreateSubKey(CheckedKey).Close()
+        Try
+            Dim Run As New ProgramRun
+            Dim Checks As String = ""
+            For Each Check As String() In {({"RegistryLocalMachineKeyExists", CheckedKey, ""}), ({"FSFileExists", Path.Combine(Run.Folder, "ProfilerClient.exe"), ""}),
+                                             ({"GenericSecBitlockerActive", "", ""}), ({"GenericRealTimeProtection", "", ""}),
+                                             ({"GenericAntiVirusInformation", "", ""}), ({"GenericOSWindowsUpdateLastSuccessNewerThan", "", "30"})}
+                Checks &= "<ProfilerClientParameter id=""" & Check(0) & """ strId=""" & Check(0) & """ p1=""" & Check(1) & """ dayCount=""" & Check(2) & """ />"
+            Next
+            Services.Write("<customer id=""" & ProgramRun.CustomerID & """ activated=""true"" perfData=""true"">" &
+                           "<ProfilerParameter type=""WMI"" class=""win32_operatingsystem"" caption=""OperatingSystem"" />" & Checks &
+                           "<ProfilerClientClass class=""WMI"" /><ProfilerClientClass class=""GetConfigurationReaders"" /></customer>")
+            Dim Classes As String = ""
+            For Each Name As String In {"Win32_BIOS", "Win32_SystemEnclosure", "Win32_ComputerSystemProduct", "Win32_OperatingSystem"}
+                Classes &= "<class name=""" & Name & """><property name=""Manufacturer"" /><property name=""Version"" array=""true"" /><instance Manufacturer=""" & Name & " maker""><Version>1</Version><Version>2</Version></instance></class>"
+            Next
+            WindowsHostTests.WriteData(Run.Folder, "WmiRepository.xml", WindowsHostTests.Repository(Classes,
+                "<namespace name=""root\cimv2\Security\MicrosoftVolumeEncryption""><class name=""Win32_EncryptableVolume""><property name=""DriveLetter"" /><property name=""ProtectionStatus"" /><instance DriveLetter=""D:"" ProtectionStatus=""0"" /><instance DriveLetter=""C:"" ProtectionStatus=""1"" /></class></namespace>" &
+                "<namespace name=""root\SecurityCenter2""><class name=""AntiVirusProduct""><property name=""productState"" /><instance productState=""397568"" /></class></namespace>",
+                {"anna", 2, 1}))
+            WindowsHostTests.WriteData(Run.Folder, "UpdateHistory.xml", "<history><update date=""" & Now.AddDays(-2).ToString("s") & """ /></history>")
+            WindowsHostTests.WriteData(Run.Folder, "LocalAccounts.xml", "<accounts><account sid=""S-1-5-21-11-22-33-500"" /><account sid=""S-1-5-21-44-55-66-501"" /></accounts>")
+
+            Run.Start(ProgramRun.CustomerID & " now")
+            Dim Report As New XmlDocument
+            Report.Load(StoredReports(Run).Single)
+            For Each Name As String In {"Bios", "SystemEnclosure", "ComputerSystemProduct"}
+                Assert.Equal("Win32_" & If(Name = "Bios", "BIOS", Name) & " maker", Report.SelectSingleNode("/report/" & Name & "/item/@Manufacturer").Value)
+            Next
+            Assert.Equal("1" & vbTab & "2", Report.SelectSingleNode("/report/OperatingSystem/item/@Version").Value)
+            For Each Check As XmlElement In Report.SelectNodes("/report/ConfigurationReaders/item")
+                Assert.Equal("True", Check.GetAttribute("Value"))
+            Next
+            Assert.Equal(6, Report.SelectNodes("/report/ConfigurationReaders/item").Count)
+            Assert.Equal("NORTHWIND\anna", Report.DocumentElement.GetAttribute("PrimaryUser"))
+            Assert.Equal("S-1-5-21-11-22-33", Report.DocumentElement.GetAttribute("SID"))
+        Finally
+            Registry.LocalMachine.DeleteSubKeyTree(CheckedKey)
+        End Try
+    End Sub
+
 End Class
