@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 Imports Xunit
 
 ''' <summary>
-''' Jobs 5, 6, 8, 12 and 13: runs of the built program against the stand-in of the profiler web
+''' Jobs 5, 6, 8, 9, 12 and 13: runs of the built program against the stand-in of the profiler web
 ''' services. A second argument skips the 120 s start-up wait.
 ''' </summary>
 Public Class ServicesTests
@@ -149,6 +149,41 @@ Public Class ServicesTests
         Finally
             Registry.LocalMachine.DeleteSubKeyTree(CheckedKey)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' An event in Windows' event XML, written the given number of days ago.
+    ''' </summary>
+    Private Shared Function LogEvent(ByVal RecordID As Integer, ByVal Provider As String, ByVal ID As Integer, ByVal Level As Integer, ByVal DaysAgo As Integer) As String
+        Return "<Event xmlns=""http://schemas.microsoft.com/win/2004/08/events/event""><System><Provider Name=""" & Provider & """ /><EventID>" & ID & "</EventID><Level>" & Level &
+               "</Level><TimeCreated SystemTime=""" & Now.AddDays(-DaysAgo).ToUniversalTime.ToString("o") & """ /><EventRecordID>" & RecordID & "</EventRecordID></System></Event>"
+    End Function
+
+    <Fact>
+    Public Sub ARunReportsOSCrashesAppCrashesBootPerformanceAndEventRulesFromTheEventLog()
+        Dim Run As New ProgramRun
+        WindowsHostTests.WriteData(Run.Folder, "EventLog.xml", "<logs>" &
+            "<log name=""System"">" & LogEvent(1, "BugCheck", 1001, 2, 1) & LogEvent(2, "BugCheck", 1001, 3, 1) & LogEvent(3, "EventLog", 6008, 2, 1) & LogEvent(4, "Kernel", 6008, 2, 1) & "</log>" &
+            "<log name=""Application"">" & LogEvent(5, "Application Error", 1000, 2, 1) & LogEvent(6, "Application Error", 1001, 2, 1) & LogEvent(7, "Application Error", 1000, 2, 10) & "</log>" &
+            "<log name=""Microsoft-Windows-Diagnostics-Performance/Operational"">" & LogEvent(8, "Diagnostics-Performance", 100, 2, 1) & LogEvent(9, "Diagnostics-Performance", 200, 2, 1) & "</log></logs>")
+        Services.Write("<customer id=""" & ProgramRun.CustomerID & """ activated=""true"" perfData=""true"">" &
+                       "<ProfilerParameter type=""WMI"" class=""Win32_OperatingSystem"" caption=""OperatingSystem"" />" &
+                       "<ProfilerClientClass class=""OSCrash"" /><ProfilerClientClass class=""OSPerformance"" />" &
+                       "<ProfilerClientClass class=""AppCrash"" lastTimestamp=""" & Now.AddDays(-5).ToString("yyyy-MM-dd HH:mm:ss") & """ />" &
+                       "<ProfilerEventParameter LogName=""System"" EventId=""6008"" EventLevel=""2"" Source=""EventLog"" />" &
+                       "<ProfilerEventParameter LogName=""Setup"" EventId=""2"" EventLevel=""4"" Source="""" /></customer>")
+        Run.Start(ProgramRun.CustomerID & " now")
+
+        Dim Report As New XmlDocument
+        Report.Load(StoredReports(Run).Single)
+        Dim Names As New XmlNamespaceManager(Report.NameTable)
+        Names.AddNamespace("e", "http://schemas.microsoft.com/win/2004/08/events/event")
+        Dim Records As Func(Of String, String) = Function(Section) String.Join(",", Report.SelectNodes("/report/" & Section & "/e:Event/e:System/e:EventRecordID", Names).Cast(Of XmlNode).Select(Function(ID) ID.InnerText))
+        Assert.Equal("1", Records("OSCrashInformation"))
+        Assert.Equal("5", Records("AppCrashInformation"))
+        Assert.Equal("8", Records("OSPerformanceInformation"))
+        Assert.Equal("3", Records("EventLogInformation[@LogName='System']"))
+        Assert.True(CType(Report.SelectSingleNode("/report/EventLogInformation[@LogName='Setup']"), XmlElement).IsEmpty)
     End Sub
 
 End Class
