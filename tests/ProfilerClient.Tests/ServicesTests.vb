@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 Imports Xunit
 
 ''' <summary>
-''' Jobs 5, 6, 8, 9, 12 and 13: runs of the built program against the stand-in of the profiler web
+''' Jobs 5, 6, 8, 9, 11, 12 and 13: runs of the built program against the stand-in of the profiler web
 ''' services. A second argument skips the 120 s start-up wait.
 ''' </summary>
 Public Class ServicesTests
@@ -108,7 +108,7 @@ Public Class ServicesTests
     End Sub
 
     <Fact>
-    Public Sub ARunReportsWmiClassesConfigurationChecksPrimaryUserAndSid()
+    Public Sub ARunReportsWmiClassesConfigurationChecksPrimaryUserSidAndOu()
         Const CheckedKey As String = "SOFTWARE\ProfilerClientTest"
         Registry.LocalMachine.CreateSubKey(CheckedKey).Close()
         Try
@@ -132,6 +132,8 @@ Public Class ServicesTests
                 {"anna", 2, 1}))
             WindowsHostTests.WriteData(Run.Folder, "UpdateHistory.xml", "<history><update date=""" & Now.AddDays(-2).ToString("s") & """ /></history>")
             WindowsHostTests.WriteData(Run.Folder, "LocalAccounts.xml", "<accounts><account sid=""S-1-5-21-11-22-33-500"" /><account sid=""S-1-5-21-44-55-66-501"" /></accounts>")
+            WindowsHostTests.WriteData(Run.Folder, "ActiveDirectory.xml", "<directory computer=""CN=PC\, 7,OU=Sales,DC=example,DC=test"">" &
+                                       "<object dn=""OU=Sales,DC=example,DC=test"" /><object dn=""CN=PC\, 7,OU=Sales,DC=example,DC=test"" /></directory>")
 
             Run.Start(ProgramRun.CustomerID & " now")
             Dim Report As New XmlDocument
@@ -146,6 +148,7 @@ Public Class ServicesTests
             Assert.Equal(6, Report.SelectNodes("/report/ConfigurationReaders/item").Count)
             Assert.Equal("NORTHWIND\anna", Report.DocumentElement.GetAttribute("PrimaryUser"))
             Assert.Equal("S-1-5-21-11-22-33", Report.DocumentElement.GetAttribute("SID"))
+            Assert.Equal("LDAP://OU=Sales,DC=example,DC=test", Report.DocumentElement.GetAttribute("OU"))
         Finally
             Registry.LocalMachine.DeleteSubKeyTree(CheckedKey)
         End Try
