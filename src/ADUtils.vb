@@ -23,7 +23,8 @@ Class ADUtils
             ' Event 4624 is a successful logon; only those written in the last fifteen days are
             ' read.
             ManagementObjSearcher = New ManagementObjectSearcher("Select * from Win32_NTLogEvent Where Logfile = 'Security' and EventCode = " & 4624 & " and TimeWritten > '" & starttime & "'")
-            For Each ManagementObj In ManagementObjSearcher.Get
+            Dim LogonEvents As ManagementObjectCollection = ManagementObjSearcher.Get
+            For Each ManagementObj In LogonEvents
                 Dim strStrings() As String = ManagementObj.Item("InsertionStrings")
                 ' Insertion string 8 is the logon type: 2 is interactive, 7 is unlock. Network and
                 ' service logons are skipped.
@@ -33,6 +34,8 @@ Class ADUtils
                     loginEvents.Add(strStrings(6) + "\" + strStrings(5))
                 End If
             Next
+            LogonEvents.Dispose()
+            ManagementObjSearcher.Dispose()
             Log("GetPrimaryUser(): Number of login events is " & loginEvents.Count.ToString, LogCategories.DebuggingLog, "")
             Dim loginList As New Dictionary(Of String, Integer)
             For Each users In loginEvents
@@ -62,6 +65,7 @@ Class ADUtils
                 Dim localKey As RegistryKey = Registry.LocalMachine
                 Dim primUserKey As RegistryKey = localKey.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Authentication\LogonUI", False)
                 currUser = CType(primUserKey.GetValue("LastLoggedOnUser"), String)
+                primUserKey.Close()
             End If
             Log("GetPrimaryUser(): " & currUser, LogCategories.DebuggingLog, "")
             Return currUser

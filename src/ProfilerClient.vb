@@ -505,6 +505,7 @@ Friend Class ParameterHelper
             ' Get profiler configuration parameters.
             '
             response = ProxyClient.profilerClientParameterQuery(request)
+            ProxyClient.Close()
             '
             ' Split array from response.
             '
@@ -590,6 +591,7 @@ Friend Class ParameterHelper
             ' Obtain events with assigned parameters.
             '
             responseEvents = ProxyClientEvent.ProfilerEventParameterQuery(request_event)
+            ProxyClientEvent.Close()
 
             ' A response of Nothing throws here and lands in the catch.
             For Each entry As ProfilerEventParameterQuery.ProfilerEventParameterType In responseEvents

@@ -19,6 +19,7 @@ Friend Class SelvarioConfigReader
             ' reports False.
             Dim rkey As RegistryKey = Registry.CurrentUser.OpenSubKey(FullRegistryPath, False)
             If Not (rkey Is Nothing) Then
+                rkey.Close()
                 Return True
             Else
                 Return False
@@ -65,6 +66,7 @@ Friend Class SelvarioConfigReader
             ' Same as the current-user check but under HKEY_LOCAL_MACHINE.
             Dim rkey As RegistryKey = Registry.LocalMachine.OpenSubKey(FullRegistryPath, False)
             If Not (rkey Is Nothing) Then
+                rkey.Close()
                 Return True
             Else
                 Return False
@@ -115,7 +117,7 @@ Friend Class SelvarioConfigReader
                 Dim fi As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(FullFilePathWithFile)
                 ' A write time exactly at the cutoff counts as too old. With Days "7", a file
                 ' last written 8 days ago fails. A missing file also fails.
-                If (fi.LastWriteTimeUtc <= Now.AddDays(-CInt(Days))) Then
+                If (fi.LastWriteTime <= Now.AddDays(-CInt(Days))) Then
                     Return False
                 Else
                     Return True
@@ -223,15 +225,16 @@ Friend Class SelvarioConfigReader
                     total = .GetTotalHistoryCount
                     upLast = .QueryHistory(0, total)
                 End With
-                ' cdt ends up holding the newest date found in the history entries.
+                ' cdt ends up holding the newest date of the history entries that succeeded
+                ' (ResultCode 2); failed, aborted or unfinished ones do not count.
                 For Each ddate In upLast
-                    If ddate.date > cdt Then
+                    If ddate.ResultCode = 2 AndAlso ddate.date > cdt Then
                         cdt = ddate.date
                     End If
                 Next
             End With
-            ' With Days "30", the check passes only if the newest history entry is later than
-            ' 30 days before now.
+            ' With Days "30", the check passes only if the newest successful history entry is
+            ' later than 30 days before now.
             If cdt > dt Then
                 Return True
             Else

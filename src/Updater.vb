@@ -83,7 +83,7 @@ Friend Class Updater
 
     Private Function DownloadNewVersion(ByVal NewVersionURL As String, ByRef FileName As String) As Boolean
         Try
-            FileName = System.IO.Path.GetTempFileName() & ".msi"
+            FileName = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid.ToString & ".msi")
             Try
                 Dim wc As New WebClient
                 wc.DownloadFile(NewVersionURL, FileName)
@@ -122,6 +122,8 @@ Friend Class Updater
                         RunCommand(Command)
                         Me.UpdateNextTaskPlus10()
                         End
+                    Else
+                        File.Delete(FileName)
                     End If
                 End If
             End If

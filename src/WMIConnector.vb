@@ -78,6 +78,7 @@ Class WMIConnector
             objOptions = Nothing
             objSearch.Dispose()
             objSearchResults.Dispose()
+            objClass.Dispose()
             objQuery = Nothing
             ' This flag is only ever set to True here. The caller must start it at False to detect
             ' failure.
@@ -85,7 +86,7 @@ Class WMIConnector
             Return Data
         Catch ex As Exception
             ExceptionLogFileName = "ProfilerWMIConnectorException_" & Host & "_" & UniqueID & ".log"
-            Log("Error in ExecProfilerQuery(): " & Host & ", " & UniqueID & ", " & ClassName & ", err=" & ex.Message, ProfilerBaseClass.LogCategories.DebuggingLog)
+            Log("Error in ExecProfilerQuery(): " & Host & ", " & UniqueID & ", " & ClassName & ", err=" & ex.Message, ProfilerBaseClass.LogCategories.ExceptionLog)
             ' Errors accumulate in ErrMsg as ";Class=message" entries, e.g. ";Win32_BIOS=Access
             ' denied".
             ErrMsg = ErrMsg & ";" & ClassName & "=" & ex.Message

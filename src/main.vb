@@ -196,12 +196,12 @@ Module Main
                 Dim oWMI As New WMIConnector
                 Dim oADutils As New ADUtils
                 ' An empty primary user is written as "N/A", so the attribute is never blank.
-                Dim PrimaryUser As String = oADutils.GetPrimaryUser
+                Dim PrimaryUser As String = System.Security.SecurityElement.Escape(oADutils.GetPrimaryUser)
                 If PrimaryUser = "" Then
                     PrimaryUser = "N/A"
                 End If
 
-                Dim OU As String = oADutils.GetOUInformation
+                Dim OU As String = System.Security.SecurityElement.Escape(oADutils.GetOUInformation)
 
                 Dim ComputerSID As String = GetComputerSID()
                 ' First checksum needed, so let's do it temporary report and then count checksum
@@ -308,8 +308,9 @@ Module Main
     ''' </summary>
     Private Sub ExecWMIProfile(ByRef Params As TaskParameters, ByRef SetTrueIfWMIDevice As Boolean, ByRef retVal As TaskReturnParameters, ByRef oXML As XMLCreator, ByRef errMsg As String, ByRef fileName As String)
         Dim MyHost As String
-        ' Reset first so the flag reflects only the queries made in this call.
+        ' Reset first so the flags reflect only the queries made in this call.
         SetTrueIfWMIDevice = False
+        retVal.TrulyCompleted = True
 
         Dim WMIConn As New WMIConnector
         MyHost = Params.Host
@@ -350,9 +351,9 @@ Module Main
             Base.Log("Gathering software information, done.", ProfilerBaseClass.LogCategories.DebuggingLog)
         End If
 
-        ' This replaces every earlier TrulyCompleted assignment in this method. The final value is
-        ' True only when errMsg is empty or whitespace after all queries.
-        retVal.TrulyCompleted = (Len(Trim(errMsg)) = 0)
+        ' The final value is True only when every element was added and errMsg is empty or
+        ' whitespace after all queries.
+        retVal.TrulyCompleted = retVal.TrulyCompleted And (Len(Trim(errMsg)) = 0)
         If retVal.TrulyCompleted = False Then retVal.ErrMsg = errMsg
 
     End Sub
@@ -387,6 +388,7 @@ Module Main
                 End If
                 evt = evtreader.ReadEvent()
             End While
+            evtreader.Dispose()
             Return OSPerformanceXML & "</OSPerformanceInformation>"
 
 
@@ -433,6 +435,7 @@ Module Main
                 evt = evtreader.ReadEvent()
 
             End While
+            evtreader.Dispose()
 
             Return AppCrashXML + "</AppCrashInformation>"
 
@@ -482,6 +485,7 @@ Module Main
                 oEvent = evtreader.ReadEvent()
 
             End While
+            evtreader.Dispose()
 
             Return OSCrashXML + "</OSCrashInformation>"
 
@@ -499,10 +503,10 @@ Module Main
     Private Function GetEventLogInformation(ByVal EventParameter As EventClass, ByVal lastDatestamp As DateTime) As String
         ' Built outside the Try so that the Catch can still return an element that identifies
         ' which rule failed.
-        Dim EventParameterInfo As String = "LogName=""" & EventParameter.LogName & """" & _
-                                            " EventID=""" & EventParameter.EventID & """" & _
-                                            " EventLevel=""" & EventParameter.EventLevel & """" & _
-                                            " EventSource=""" & EventParameter.Source & """"
+        Dim EventParameterInfo As String = "LogName=""" & System.Security.SecurityElement.Escape(EventParameter.LogName) & """" & _
+                                            " EventID=""" & System.Security.SecurityElement.Escape(EventParameter.EventID) & """" & _
+                                            " EventLevel=""" & System.Security.SecurityElement.Escape(EventParameter.EventLevel) & """" & _
+                                            " EventSource=""" & System.Security.SecurityElement.Escape(EventParameter.Source) & """"
 
         Try
             ' Alustetaan xml:n juuritieto
@@ -549,6 +553,7 @@ Module Main
                 Event_ = evtreader.ReadEvent()
 
             End While
+            evtreader.Dispose()
 
             Return SearchResult_XML + "</EventLogInformation>"
 

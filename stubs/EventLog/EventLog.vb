@@ -31,6 +31,7 @@ Namespace System.Diagnostics.Eventing.Reader
     End Class
 
     Public Class EventLogReader
+        Implements IDisposable
 
         Private ReadOnly Events As New Queue(Of XmlElement)
 
@@ -58,6 +59,13 @@ Namespace System.Diagnostics.Eventing.Reader
         Public Function ReadEvent() As EventRecord
             Return If(Events.Count = 0, Nothing, New EventRecord(Events.Dequeue()))
         End Function
+
+        ''' <summary>
+        ''' Drops the events not yet read.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Events.Clear()
+        End Sub
 
     End Class
 

@@ -4,7 +4,7 @@ Imports System.Xml
 ' Stand-in for the Windows Update Agent's COM object "Microsoft.Update.Session", which
 ' SelvarioConfigReader creates with CreateObject. It holds only the members called there: an update
 ' searcher whose history comes from UpdateHistory.xml beside the program, newest first, as the
-' agent gives it.
+' agent gives it, each entry with its date and the agent's result code (2 succeeded, 4 failed).
 <ComVisible(True), ProgId("Microsoft.Update.Session")>
 Public Class UpdateSession
 
@@ -22,7 +22,7 @@ Public Class UpdateSearcher
         Dim Document As New XmlDocument
         Document.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdateHistory.xml"))
         For Each Entry As XmlElement In Document.DocumentElement.SelectNodes("update")
-            History.Add(New UpdateHistoryEntry(XmlConvert.ToDateTime(Entry.GetAttribute("date"), XmlDateTimeSerializationMode.Local)))
+            History.Add(New UpdateHistoryEntry(XmlConvert.ToDateTime(Entry.GetAttribute("date"), XmlDateTimeSerializationMode.Local), CInt(Entry.GetAttribute("result"))))
         Next
         History.Sort(Function(First, Second) Second.Date.CompareTo(First.Date))
     End Sub
@@ -43,9 +43,11 @@ End Class
 Public Class UpdateHistoryEntry
 
     Public ReadOnly Property [Date] As Date
+    Public ReadOnly Property ResultCode As Integer
 
-    Friend Sub New(ByVal [Date] As Date)
+    Friend Sub New(ByVal [Date] As Date, ByVal ResultCode As Integer)
         Me.Date = [Date]
+        Me.ResultCode = ResultCode
     End Sub
 
 End Class

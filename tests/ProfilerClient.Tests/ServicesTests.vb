@@ -130,10 +130,10 @@ Public Class ServicesTests
                 "<namespace name=""root\cimv2\Security\MicrosoftVolumeEncryption""><class name=""Win32_EncryptableVolume""><property name=""DriveLetter"" /><property name=""ProtectionStatus"" /><instance DriveLetter=""D:"" ProtectionStatus=""0"" /><instance DriveLetter=""C:"" ProtectionStatus=""1"" /></class></namespace>" &
                 "<namespace name=""root\SecurityCenter2""><class name=""AntiVirusProduct""><property name=""productState"" /><instance productState=""397568"" /></class></namespace>",
                 {"anna", 2, 1}))
-            WindowsHostTests.WriteData(Run.Folder, "UpdateHistory.xml", "<history><update date=""" & Now.AddDays(-2).ToString("s") & """ /></history>")
+            WindowsHostTests.WriteData(Run.Folder, "UpdateHistory.xml", "<history><update date=""" & Now.AddDays(-2).ToString("s") & """ result=""2"" /></history>")
             WindowsHostTests.WriteData(Run.Folder, "LocalAccounts.xml", "<accounts><account sid=""S-1-5-21-11-22-33-500"" /><account sid=""S-1-5-21-44-55-66-501"" /></accounts>")
-            WindowsHostTests.WriteData(Run.Folder, "ActiveDirectory.xml", "<directory computer=""CN=PC\, 7,OU=Sales,DC=example,DC=test"">" &
-                                       "<object dn=""OU=Sales,DC=example,DC=test"" /><object dn=""CN=PC\, 7,OU=Sales,DC=example,DC=test"" /></directory>")
+            WindowsHostTests.WriteData(Run.Folder, "ActiveDirectory.xml", "<directory computer=""CN=PC\, 7,OU=R&amp;D,DC=example,DC=test"">" &
+                                       "<object dn=""OU=R&amp;D,DC=example,DC=test"" /><object dn=""CN=PC\, 7,OU=R&amp;D,DC=example,DC=test"" /></directory>")
 
             Run.Start(ProgramRun.CustomerID & " now")
             Dim Report As New XmlDocument
@@ -148,7 +148,7 @@ Public Class ServicesTests
             Assert.Equal(6, Report.SelectNodes("/report/ConfigurationReaders/item").Count)
             Assert.Equal("NORTHWIND\anna", Report.DocumentElement.GetAttribute("PrimaryUser"))
             Assert.Equal("S-1-5-21-11-22-33", Report.DocumentElement.GetAttribute("SID"))
-            Assert.Equal("LDAP://OU=Sales,DC=example,DC=test", Report.DocumentElement.GetAttribute("OU"))
+            Assert.Equal("LDAP://OU=R&D,DC=example,DC=test", Report.DocumentElement.GetAttribute("OU"))
         Finally
             Registry.LocalMachine.DeleteSubKeyTree(CheckedKey)
         End Try
@@ -174,7 +174,7 @@ Public Class ServicesTests
                        "<ProfilerClientClass class=""OSCrash"" /><ProfilerClientClass class=""OSPerformance"" />" &
                        "<ProfilerClientClass class=""AppCrash"" lastTimestamp=""" & Now.AddDays(-5).ToString("yyyy-MM-dd HH:mm:ss") & """ />" &
                        "<ProfilerEventParameter LogName=""System"" EventId=""6008"" EventLevel=""2"" Source=""EventLog"" />" &
-                       "<ProfilerEventParameter LogName=""Setup"" EventId=""2"" EventLevel=""4"" Source="""" /></customer>")
+                       "<ProfilerEventParameter LogName=""Setup"" EventId=""2"" EventLevel=""4"" Source=""&quot;R&amp;D&quot;"" /></customer>")
         Run.Start(ProgramRun.CustomerID & " now")
 
         Dim Report As New XmlDocument
@@ -186,7 +186,9 @@ Public Class ServicesTests
         Assert.Equal("5", Records("AppCrashInformation"))
         Assert.Equal("8", Records("OSPerformanceInformation"))
         Assert.Equal("3", Records("EventLogInformation[@LogName='System']"))
-        Assert.True(CType(Report.SelectSingleNode("/report/EventLogInformation[@LogName='Setup']"), XmlElement).IsEmpty)
+        Dim MissingLog As XmlElement = CType(Report.SelectSingleNode("/report/EventLogInformation[@LogName='Setup']"), XmlElement)
+        Assert.True(MissingLog.IsEmpty)
+        Assert.Equal("""R&D""", MissingLog.GetAttribute("EventSource"))
     End Sub
 
 End Class

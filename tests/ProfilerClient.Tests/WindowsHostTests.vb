@@ -73,12 +73,15 @@ Public Class WindowsHostTests
     End Sub
 
     <Fact>
-    Public Sub WindowsUpdateAgeCountsTheNewestUpdate()
+    Public Sub WindowsUpdateAgeCountsTheNewestSuccessfulUpdate()
         Dim Reader As New SelvarioConfigReader
         WriteData(AppDomain.CurrentDomain.BaseDirectory, "UpdateHistory.xml", "<history>" &
-                  "<update date=""" & Now.AddDays(-2).ToString("s") & """ /><update date=""" & Now.AddDays(-100).ToString("s") & """ /></history>")
+                  "<update date=""" & Now.AddDays(-2).ToString("s") & """ result=""2"" /><update date=""" & Now.AddDays(-100).ToString("s") & """ result=""2"" /></history>")
         Assert.True(Reader.GenericOSWindowsUpdateLastSuccessNewerThan("30"))
         Assert.False(Reader.GenericOSWindowsUpdateLastSuccessNewerThan("1"))
+        WriteData(AppDomain.CurrentDomain.BaseDirectory, "UpdateHistory.xml", "<history>" &
+                  "<update date=""" & Now.AddDays(-2).ToString("s") & """ result=""4"" /><update date=""" & Now.AddDays(-100).ToString("s") & """ result=""2"" /></history>")
+        Assert.False(Reader.GenericOSWindowsUpdateLastSuccessNewerThan("30"))
     End Sub
 
 End Class
