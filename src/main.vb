@@ -97,7 +97,6 @@ Module Main
                 End With
 
                 ' Alustetaan kapuloiden epäonnistumispaketit
-                Dim returnParams As New TaskReturnParameters
                 Dim WMIReturn As New TaskReturnParameters
 
                 ' Alustetaan katselmukset
@@ -107,7 +106,6 @@ Module Main
                 Dim ReportName As String = ""
 
                 ' Suoritetaan WMI profiilinkeruu näin:
-                Dim ReportXML As String
                 Dim oXML As New XMLCreator
                 If isProfilerClientClassIncluded("WMI", ClientParameters) Then
                     Console.WriteLine("1/6 Computer hardware configuration and software after 10sec sleep")
@@ -119,7 +117,6 @@ Module Main
                     WMIParams.GatherSoftwareInformation = True
                     ExecWMIProfile(WMIParams, wmiOn, WMIReturn, oXML, ReportType, ReportName)
                 End If
-                ReportXML = oXML.XML
 
                 ' Seuraavaksi suoritetaan tapahtumalokien raportointi:
                 Dim oCrashXML As String = ""
@@ -193,7 +190,6 @@ Module Main
 
 
                 ' Syötetään profiilitiedoista ClientXML-elementtien ympärille report-elementin sisään
-                Dim oWMI As New WMIConnector
                 Dim oADutils As New ADUtils
                 ' An empty primary user is written as "N/A", so the attribute is never blank.
                 Dim PrimaryUser As String = System.Security.SecurityElement.Escape(oADutils.GetPrimaryUser)
@@ -367,7 +363,6 @@ Module Main
             Dim OSPerformanceXML As String = "<OSPerformanceInformation>"
             Dim LogName As String = "Microsoft-Windows-Diagnostics-Performance/Operational"
             Dim query As String = "*"
-            Dim doc As New System.Xml.XmlDocument()
             Dim evtquery As New System.Diagnostics.Eventing.Reader.EventLogQuery(LogName, System.Diagnostics.Eventing.Reader.PathType.LogName, query)
             Dim evtreader As System.Diagnostics.Eventing.Reader.EventLogReader
             Try
@@ -376,7 +371,6 @@ Module Main
                 ' A missing log is reported as an empty element rather than an error.
                 Return ("<OSPerformanceInformation />")
             End Try
-            Dim i As Integer = 0
             Dim evt As System.Diagnostics.Eventing.Reader.EventRecord = evtreader.ReadEvent
             While Not (evt Is Nothing)
                 If evt.TimeCreated >= lastDatestamp Then
@@ -412,7 +406,6 @@ Module Main
             Dim query As String = "*"
 
             ' Alustetaan kysely
-            Dim doc As New System.Xml.XmlDocument()
             Dim evtquery As New System.Diagnostics.Eventing.Reader.EventLogQuery(LogName, System.Diagnostics.Eventing.Reader.PathType.LogName, query)
             Dim evtreader As System.Diagnostics.Eventing.Reader.EventLogReader
             Try
@@ -460,7 +453,6 @@ Module Main
             Dim query As String = "*"
 
             ' Alustetaan kysely
-            Dim doc As New System.Xml.XmlDocument()
             Dim evtquery As New System.Diagnostics.Eventing.Reader.EventLogQuery(LogName, System.Diagnostics.Eventing.Reader.PathType.LogName, query)
             Dim evtreader As System.Diagnostics.Eventing.Reader.EventLogReader
             Try
@@ -517,7 +509,6 @@ Module Main
             Dim query As String = "*"
 
             ' Alustetaan kysely
-            Dim doc As New System.Xml.XmlDocument()
             Dim evtquery As New System.Diagnostics.Eventing.Reader.EventLogQuery(LogName, System.Diagnostics.Eventing.Reader.PathType.LogName, query)
             Dim evtreader As System.Diagnostics.Eventing.Reader.EventLogReader
             Try
