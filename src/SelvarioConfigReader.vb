@@ -216,7 +216,7 @@ Friend Class SelvarioConfigReader
         Dim cdt As Object
         Dim dt As DateTime = Now.AddDays(-CInt(Days))
         Try
-            Dim ddate As Object
+            Dim entry As Object
             Dim uplast As Object
             Dim total As Object
             ' The update objects are late-bound COM, so members are resolved at run time.
@@ -227,9 +227,9 @@ Friend Class SelvarioConfigReader
                 End With
                 ' cdt ends up holding the newest date of the history entries that succeeded
                 ' (ResultCode 2); failed, aborted or unfinished ones do not count.
-                For Each ddate In upLast
-                    If ddate.ResultCode = 2 AndAlso ddate.date > cdt Then
-                        cdt = ddate.date
+                For Each entry In upLast
+                    If entry.ResultCode = 2 AndAlso entry.date > cdt Then
+                        cdt = entry.date
                     End If
                 Next
             End With

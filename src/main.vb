@@ -101,7 +101,7 @@ Module Main
 
                 ' Alustetaan katselmukset
                 Dim wmiOn As Boolean = False
-                Dim ReportType As String = ""
+                Dim WMIErrMsg As String = ""
 
                 Dim ReportName As String = ""
 
@@ -115,11 +115,11 @@ Module Main
 
                     Base.Log("Main(): ExecWMIProfile()", ProfilerBaseClass.LogCategories.DebuggingLog)
                     WMIParams.GatherSoftwareInformation = True
-                    ExecWMIProfile(WMIParams, wmiOn, WMIReturn, oXML, ReportType, ReportName)
+                    ExecWMIProfile(WMIParams, wmiOn, WMIReturn, oXML, WMIErrMsg, ReportName)
                 End If
 
                 ' Seuraavaksi suoritetaan tapahtumalokien raportointi:
-                Dim oCrashXML As String = ""
+                Dim AppCrashXML As String = ""
                 Dim OSCrashXML As String = ""
                 Dim OSPerformanceXML As String = ""
                 Dim oEventLogXML As String = ""
@@ -138,7 +138,7 @@ Module Main
                         Console.WriteLine("3/6 Application reliability after 10sec sleep")
                         Threading.Thread.Sleep(10000)
                         Base.Log("Main(): GetAppCrashInformation()", ProfilerBaseClass.LogCategories.DebuggingLog)
-                        oCrashXML = GetAppCrashInformation(getProfilerClientClassLastTimestamp("AppCrash", ClientParameters))
+                        AppCrashXML = GetAppCrashInformation(getProfilerClientClassLastTimestamp("AppCrash", ClientParameters))
                     End If
 
                     ' This timestamp is read before the inclusion check because the event-log step
@@ -183,7 +183,7 @@ Module Main
                 ' blank lines only.
                 Dim ClientXML As String = oXML.XML & vbNewLine & _
                                           OSCrashXML & vbNewLine & _
-                                          oCrashXML & vbNewLine & _
+                                          AppCrashXML & vbNewLine & _
                                           oEventLogXML & vbNewLine & _
                                           OSPerformanceXML & vbNewLine & _
                                           ConfigurationXML & vbNewLine
@@ -619,7 +619,7 @@ Module Main
             Dim MyResults As New DataContainer
             Dim Reader As New SelvarioConfigReader
             Dim item As PropertyPair
-            Dim container As PropertyPair
+            Dim item_StrID As PropertyPair
             For Each Parameter As ConfigurationReaderClass In Parameters.Items
                 ' Alustetaan rivikohtainen Container
                 Dim MyRowData As New PropertyPairs
@@ -629,10 +629,10 @@ Module Main
                 item.Value = Parameter.ID
                 MyRowData.Items.Add(item)
 
-                container = New PropertyPair
-                container.Caption = "StrID"
-                container.Value = Parameter.StrID
-                MyRowData.Items.Add(container)
+                item_StrID = New PropertyPair
+                item_StrID.Caption = "StrID"
+                item_StrID.Value = Parameter.StrID
+                MyRowData.Items.Add(item_StrID)
 
                 ' Lisätään parametrin eka kenttä
                 Dim item_p1 As New PropertyPair
@@ -752,8 +752,8 @@ Module Main
             Dim bind As New System.ServiceModel.BasicHttpBinding(BasicHttpSecurityMode.Transport)
             bind.Name = "BasicHttpBinding_Profiler"
             bind.Security.Transport.ClientCredentialType = HttpClientCredentialType.Basic
-            Dim endpointAddresss As New System.ServiceModel.EndpointAddress(Base.EndpointPrefix & "/profilerclient/v107/profilersetupquery")
-            Dim port As New ProfilerClientSetupQuery.profilerClientSetupQueryPortTypeClient(bind, endpointAddresss)
+            Dim endpointAddress As New System.ServiceModel.EndpointAddress(Base.EndpointPrefix & "/profilerclient/v107/profilersetupquery")
+            Dim port As New ProfilerClientSetupQuery.profilerClientSetupQueryPortTypeClient(bind, endpointAddress)
 
             ' ProfilerClientSetupQuery
             Dim ProfilerClientSetupQuery_request As New ProfilerClientSetupQuery.ProfilerClientSetupQueryRequestType
@@ -765,7 +765,7 @@ Module Main
             ProfilerClientSetupQuery_request.InstallationID = Base.GetInstallationIDSetting
             port.ClientCredentials.UserName.UserName = Base.GetUsernameForAuth
             port.ClientCredentials.UserName.Password = Base.GetPasswordForAuth
-            Base.LogRequest(ProfilerClientSetupQuery_request, "ProfilerClient.Main.RefreshProfilerClientSetup", endpointAddresss)
+            Base.LogRequest(ProfilerClientSetupQuery_request, "ProfilerClient.Main.RefreshProfilerClientSetup", endpointAddress)
             ProfilerClientSetupQuery_response = port.profilerClientSetupQuery(ProfilerClientSetupQuery_request)
             ProfilerClientActivated = ProfilerClientSetupQuery_response.ProfilerClientSetup.ActivationSetup.ProfilerClientActivated
             ProfilerPerformanceDataActivated = ProfilerClientSetupQuery_response.ProfilerClientSetup.ActivationSetup.PerfDataActivated
