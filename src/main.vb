@@ -201,7 +201,7 @@ Module Main
 
                 Dim ComputerSID As String = GetComputerSID()
                 ' First checksum needed, so let's do it temporary report and then count checksum
-                Dim TempFinalXML As String = "<report Type=""Client"" JobName=""" & WMIParams.JobName & """ JobDescription=""" & WMIParams.JobDescription & """ ProductID=""" & "30" & """ CustomerID=""" & CustomerID & """ Host=""" & WMIParams.Host & """ StartTime=""" & BeginningTime & """ EndTime=""" & EndingTime & """ Version=""1.0.71" & """ TrulyCompleted=""" & WMIReturn.TrulyCompleted & """ InstallationID=""" & Base.GetInstallationIDSetting & """ PrimaryUser=""" & PrimaryUser & """ SID=""" & ComputerSID & """ OU=""" & OU & """" & ">" & ClientXML & "</report>"
+                Dim TempFinalXML As String = "<report Type=""Client"" JobName=""" & WMIParams.JobName & """ JobDescription=""" & WMIParams.JobDescription & """ ProductID=""30"" CustomerID=""" & CustomerID & """ Host=""" & WMIParams.Host & """ StartTime=""" & BeginningTime & """ EndTime=""" & EndingTime & """ Version=""" & ProfilerBaseClass.Version & """ TrulyCompleted=""" & WMIReturn.TrulyCompleted & """ InstallationID=""" & Base.GetInstallationIDSetting & """ PrimaryUser=""" & PrimaryUser & """ SID=""" & ComputerSID & """ OU=""" & OU & """>" & ClientXML & "</report>"
                 ' Count checksum
                 Dim CheckSum As String
                 ' The checksum covers this first string, which has no CheckSum attribute. The
@@ -210,7 +210,7 @@ Module Main
                 CheckSum = Base.GetChecksum(TempFinalXML)
 
                 ' Create whole report again, but this time insert checksum
-                Dim FinalXML As String = "<report Type=""Client"" JobName=""" & WMIParams.JobName & """ JobDescription=""" & WMIParams.JobDescription & """ ProductID=""" & "30" & """ CustomerID=""" & CustomerID & """ Host=""" & WMIParams.Host & """ StartTime=""" & BeginningTime & """ EndTime=""" & EndingTime & """ Version=""1.0.71" & """ TrulyCompleted=""" & WMIReturn.TrulyCompleted & """ InstallationID=""" & Base.GetInstallationIDSetting & """ PrimaryUser=""" & PrimaryUser & """ SID=""" & ComputerSID & """ OU=""" & OU & """ CheckSum=""" & CheckSum & """" & ">" & ClientXML & "</report>"
+                Dim FinalXML As String = "<report Type=""Client"" JobName=""" & WMIParams.JobName & """ JobDescription=""" & WMIParams.JobDescription & """ ProductID=""30"" CustomerID=""" & CustomerID & """ Host=""" & WMIParams.Host & """ StartTime=""" & BeginningTime & """ EndTime=""" & EndingTime & """ Version=""" & ProfilerBaseClass.Version & """ TrulyCompleted=""" & WMIReturn.TrulyCompleted & """ InstallationID=""" & Base.GetInstallationIDSetting & """ PrimaryUser=""" & PrimaryUser & """ SID=""" & ComputerSID & """ OU=""" & OU & """ CheckSum=""" & CheckSum & """>" & ClientXML & "</report>"
                 Base.Log("Main(): Constructing XML done.", ProfilerBaseClass.LogCategories.DebuggingLog)
 
                 ' Muodostetaan tallennettavan tiedoston nimi
