@@ -572,9 +572,6 @@ Friend Class ParameterHelper
             '
             ' Set the HTTPS endpoint to our Windows Asset.
             '
-            Dim ServiceBinding2 As New ServiceModel.BasicHttpBinding(ServiceModel.BasicHttpSecurityMode.Transport)
-            ServiceBinding2.Name = "BasicHttpBinding_Profiler"
-            ServiceBinding2.Security.Transport.ClientCredentialType = ServiceModel.HttpClientCredentialType.Basic
             Dim ServiceEndPoint2 As New EndpointAddress(EndpointPrefix & "/profilerclient/v107/profilereventparameterquery")
             Dim ProxyClientEvent As New ProfilerEventParameterQuery.clientEventParameterClient(ServiceBinding, ServiceEndPoint2)
             Dim request_event As New ProfilerEventParameterQuery.ProfilerEventParameterQueryRequestType

@@ -190,7 +190,6 @@ Friend Class SelvarioConfigReader
     Protected Friend Function GenericAntiVirusInformation() As Boolean
         Try
             Dim mObject As ManagementObject
-            Dim Information As String = ""
             Dim mSearcher As New System.Management.ManagementObjectSearcher("\\.\ROOT\SecurityCenter2", "Select * from AntiVirusProduct")
             For Each mObject In mSearcher.Get()
                 Dim hextouse As String = Hex(mObject.Properties("ProductState").Value.ToString)
@@ -217,11 +216,11 @@ Friend Class SelvarioConfigReader
         Dim dt As DateTime = Now.AddDays(-CInt(Days))
         Try
             Dim entry As Object
-            Dim uplast As Object
+            Dim upLast As Object
             Dim total As Object
             ' The update objects are late-bound COM, so members are resolved at run time.
             With CreateObject("Microsoft.Update.Session")
-                With .CreateupdateSearcher()
+                With .CreateUpdateSearcher()
                     total = .GetTotalHistoryCount
                     upLast = .QueryHistory(0, total)
                 End With

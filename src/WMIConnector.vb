@@ -189,9 +189,9 @@ Class WMIConnector
             ' The parameters are fetched again on every call because the shared variable was
             ' replaced by the output object of the previous InvokeMethod.
             objManagementBaseObject = objManagementClass.GetMethodParameters("GetStringValue")
-            ' hDefKey 0x80000002 is HKEY_LOCAL_MACHINE. The literal alone is a negative Integer,
-            ' so its hex text is passed through CLng to get a Long.
-            objManagementBaseObject.SetPropertyValue("hDefKey", CLng("&H" & Hex(&H80000002)))
+            ' hDefKey 0x80000002 is HKEY_LOCAL_MACHINE, passed as a Long: without the L suffix the
+            ' literal is a negative Integer.
+            objManagementBaseObject.SetPropertyValue("hDefKey", &H80000002L)
             ' KeyName must end with a backslash, since SubKey is appended directly.
             objManagementBaseObject.SetPropertyValue("sSubKeyName", KeyName & SubKey)
             objManagementBaseObject.SetPropertyValue("sValueName", ItemName)
@@ -228,7 +228,6 @@ Class WMIConnector
 
         Dim ps As New PropertyPairs
         Try
-            Dim p As New PropertyPair
             ' Values are read in this fixed order. Name, Version and InstallDate use the same
             ' captions as GetProducts; Publisher does not.
             ps.Items.Add(GetItemData(Host, KeyName, SubKey, "DisplayName", "Name", UniqueID, objManagementClass, objManagementBaseObject))
@@ -258,7 +257,6 @@ Class WMIConnector
         Dim objManagementScope As System.Management.ManagementScope
 
         Try
-            Dim PropertyPairs As New PropertyPairs
             objManagementScope = New System.Management.ManagementScope
             System.Threading.Thread.Sleep(25)
             objManagementScope.Path.Server = Host
@@ -275,7 +273,7 @@ Class WMIConnector
             System.Threading.Thread.Sleep(25)
             objManagementBaseObject = objManagementClass.GetMethodParameters("EnumKey")
             System.Threading.Thread.Sleep(25)
-            objManagementBaseObject.SetPropertyValue("hDefKey", CLng("&H" & Hex(&H80000002)))
+            objManagementBaseObject.SetPropertyValue("hDefKey", &H80000002L)
             objManagementBaseObject.SetPropertyValue("sSubKeyName", KeyPath)
             System.Threading.Thread.Sleep(25)
             ' EnumKey lists the subkey names under HKEY_LOCAL_MACHINE\KeyPath. When sNames is
