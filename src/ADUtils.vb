@@ -17,18 +17,17 @@ Class ADUtils
             Dim ManagementObj As ManagementObject
             Dim ManagementObjSearcher As ManagementObjectSearcher
             Dim maxLogon As Integer
-            Dim endtime As String = ManagementDateTimeConverter.ToDmtfDateTime(Now)
             Dim starttime As String = ManagementDateTimeConverter.ToDmtfDateTime(Now.AddDays(-15))
             Dim currUser As String
             ' Event 4624 is a successful logon; only those written in the last fifteen days are
             ' read.
-            ManagementObjSearcher = New ManagementObjectSearcher("Select * from Win32_NTLogEvent Where Logfile = 'Security' and EventCode = " & 4624 & " and TimeWritten > '" & starttime & "'")
+            ManagementObjSearcher = New ManagementObjectSearcher("Select * from Win32_NTLogEvent Where Logfile = 'Security' and EventCode = 4624 and TimeWritten > '" & starttime & "'")
             Dim LogonEvents As ManagementObjectCollection = ManagementObjSearcher.Get
             For Each ManagementObj In LogonEvents
                 Dim strStrings() As String = ManagementObj.Item("InsertionStrings")
                 ' Insertion string 8 is the logon type: 2 is interactive, 7 is unlock. Network and
                 ' service logons are skipped.
-                If (strStrings(8) = 2.0 Or strStrings(8) = 7) Then
+                If (strStrings(8) = 2 Or strStrings(8) = 7) Then
                     ' Insertion strings 6 and 5 are the target domain and user name, giving
                     ' DOMAIN\USERNAME.
                     loginEvents.Add(strStrings(6) + "\" + strStrings(5))
